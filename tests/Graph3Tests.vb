@@ -1,0 +1,70 @@
+Public Class Graph3Tests
+    Private bmp As New Bitmap(320, 260)
+    Private gr As Graphics = Graphics.FromImage(bmp)
+
+    ' The plot of the issues: pixels 40..280 by 20..220, y1 above y2 on the screen.
+    Private Function Plot(ByVal xn1 As Single, ByVal xn2 As Single) As Graph3
+        Return New Graph3(gr, 40, 20, 280, 220, xn1, -1, xn2, 1)
+    End Function
+
+    ' Counts the pixels of a rectangle that something was drawn on.
+    Private Function Ink(ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer) As Integer
+        Dim n As Integer = 0
+        gr.Flush()
+        For i = x To x + w - 1
+            For j = y To y + h - 1
+                If bmp.GetPixel(i, j).A > 0 Then n += 1
+            Next
+        Next
+        Return n
+    End Function
+
+    Private Function Px(ByVal x As Integer, ByVal y As Integer) As Integer
+        gr.Flush()
+        Return bmp.GetPixel(x, y).ToArgb()
+    End Function
+
+    <Fact>
+    Sub ClearFrameCoversTheMarginAndDrawFrameLinesTheFourSides()
+        Dim p = Plot(0, 10)
+        p.ClearFrame(Color.Red)
+        Assert.Equal(Color.Red.ToArgb(), Px(39, 19))
+        Assert.Equal(Color.Red.ToArgb(), Px(280, 220))
+        Assert.Equal(0, Ink(0, 0, 320, 17))
+        p.DrawFrame(Color.Blue, 1)
+        For Each pt In {New Point(38, 120), New Point(282, 120), New Point(160, 18), New Point(160, 222)}
+            Assert.Equal(Color.Blue.ToArgb(), Px(pt.X, pt.Y))
+        Next
+        Assert.Equal(Color.Red.ToArgb(), Px(160, 120))
+    End Sub
+
+    <Fact>
+    Sub DrawEllipseDrawsInsideTheFrameOnly()
+        Dim p = Plot(0, 10)
+        p.DrawEllipse(2, 0.5, 12, -0.5, Color.Red, 1)
+        Assert.Equal(0, Ink(0, 0, 320, 260))
+        p.DrawEllipse(2, 0.5, 8, -0.5, Color.Red, 1)
+        Assert.True(Ink(86, 115, 5, 10) > 0)
+        Assert.True(Ink(230, 115, 5, 10) > 0)
+        Assert.Equal(0, Ink(120, 100, 80, 40))
+    End Sub
+
+    ' Each code leaves blank the side of the point, (160, 120), that its text must not reach.
+    <Theory>
+    <InlineData("CL", 0, 0, 160, 260)>
+    <InlineData("CR", 160, 0, 160, 260)>
+    <InlineData("BC", 0, 120, 320, 140)>
+    <InlineData("TC", 0, 0, 320, 120)>
+    Sub AlignedDrawtextSitsOnItsSideOfThePoint(ByVal align As String, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer)
+        Plot(0, 10).Drawtext("100", 5, 0, Color.Black, 10, align, 4, 4)
+        Assert.True(Ink(0, 0, 320, 260) > 0)
+        Assert.Equal(0, Ink(x, y, w, h))
+    End Sub
+
+    <Fact>
+    Sub DrawtextWithAnUnknownCodePutsItsTopLeftAtThePoint()
+        Plot(0, 10).Drawtext("100", 5, 0, Color.Black, 10, "XX", 20, 20)
+        Assert.Equal(0, Ink(0, 0, 320, 120) + Ink(0, 0, 160, 260))
+        Assert.True(Ink(160, 120, 12, 12) > 0)
+    End Sub
+End Class
