@@ -73,11 +73,12 @@ Public Class Graph3
         PCnv(x1, y1, x2, y2)
         ' Keeps the first conversion, because the next PCnv call overwrites xx1..yy2.
         Xo1 = xx1 : Xo2 = xx2 : YO1 = yy1 : YO2 = yy2
-        PCnv(x1, y1, x2, y2)
+        ' The pixels of value 0, where "T" and "+" draw their axes.
+        PCnv(0, 0, 0, 0)
         index = StrConv(index, VbStrConv.ProperCase)
         Select Case index
             Case "T"
-                g.DrawLine(MyPen, CInt(Xo1), CInt(xx1), CInt(Xo2), CInt(yy1))
+                g.DrawLine(MyPen, CInt(Xo1), CInt(yy1), CInt(Xo2), CInt(yy1))
                 g.DrawLine(MyPen, CInt(Xo1), CInt(YO1), CInt(Xo1), CInt(YO2))
             Case "L"
                 g.DrawLine(MyPen, CInt(Xo1), CInt(YO1), CInt(Xo2), CInt(YO1))

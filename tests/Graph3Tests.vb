@@ -67,4 +67,17 @@ Public Class Graph3Tests
         Assert.Equal(0, Ink(0, 0, 320, 120) + Ink(0, 0, 160, 260))
         Assert.True(Ink(160, 120, 12, 12) > 0)
     End Sub
+
+    ' Value 0 is at (160, 120); "T" is given in lower case, as StrConv makes it proper case.
+    <Fact>
+    Sub DrawAxisCrossesAtZeroForPlusAndDrawsTheTimeAxisForT()
+        Dim p As New Graph3(gr, 40, 20, 280, 220, -5, -1, 5, 1)
+        p.DrawAxis(-5, 5, -1, 1, Color.Black, 1, "+")
+        Assert.Equal(2, Ink(100, 120, 1, 1) + Ink(160, 60, 1, 1))
+        Assert.Equal(0, Ink(40, 60, 1, 1) + Ink(100, 220, 1, 1))
+        gr.Clear(Color.Transparent)
+        p.DrawAxis(-5, 5, -1, 1, Color.Black, 1, "t")
+        Assert.Equal(2, Ink(100, 120, 1, 1) + Ink(40, 60, 1, 1))
+        Assert.Equal(0, Ink(160, 60, 1, 1) + Ink(160, 130, 1, 1))
+    End Sub
 End Class
