@@ -107,7 +107,7 @@ Public Class Graph3
 
     Sub DrawBox(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal cl As System.Drawing.Color, ByVal wl As Integer)
         PCnv(x1, y1, x2, y2)
-        If (xx1 > Lx1 And xx1 < Lx2 And yy1 > Ly2 And yy1 < Ly1 And xx2 > Lx1 And xx2 < Lx2 And yy2 > Ly2 And yy2 < Ly1) Then
+        If (xx1 > Lx1 And xx1 < Lx2 And yy1 < Ly2 And yy1 > Ly1 And xx2 > Lx1 And xx2 < Lx2 And yy2 < Ly2 And yy2 > Ly1) Then
             MyPen.Color = cl : MyPen.Width = wl
             g.DrawLine(MyPen, xx1, yy1, xx1, yy2)
             g.DrawLine(MyPen, xx2, yy1, xx2, yy2)
@@ -126,9 +126,9 @@ Public Class Graph3
     End Sub
 
     Sub PutAPoint(ByVal x As Double, ByVal y As Double, ByVal cl As System.Drawing.Color, ByVal wl As Integer)
-        MyBrush.Color = cl : MyPen.Width = wl
+        MyBrush.Color = cl : MyPen.Color = cl : MyPen.Width = wl
         PCnv(x, y, 0, 0)
-        If xx1 > Lx1 And xx1 < Lx2 And yy1 > Ly2 And yy1 < Ly1 Then
+        If xx1 > Lx1 And xx1 < Lx2 And yy1 < Ly2 And yy1 > Ly1 Then
             g.DrawLine(MyPen, CInt(xOld), CInt(yOld), CInt(xx1), CInt(yy1))
             g.FillRectangle(MyBrush, CInt(xx1), CInt(yy1), 1, 1)
         End If
@@ -140,7 +140,7 @@ Public Class Graph3
     Sub DrawLine(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal cl As System.Drawing.Color, ByVal wl As Integer)
         PCnv(x1, y1, x2, y2)
         MyPen.Color = cl : MyPen.Width = wl
-        If xx1 > Lx1 And xx1 < Lx2 And yy1 > Ly2 And yy1 < Ly1 And xx2 > Lx1 And xx2 < Lx2 And yy2 > Ly2 And yy2 < Ly1 Then
+        If xx1 > Lx1 And xx1 < Lx2 And yy1 < Ly2 And yy1 > Ly1 And xx2 > Lx1 And xx2 < Lx2 And yy2 < Ly2 And yy2 > Ly1 Then
             g.DrawLine(MyPen, xx1, yy1, xx2, yy2)
         End If
         ' The second endpoint becomes the current position, so DrawLineTo continues from there.
@@ -152,7 +152,7 @@ Public Class Graph3
         PCnv(x, y, 0, 0)
         ' A segment is drawn only when both ends are inside the frame. Points outside the frame
         ' break the trace instead of drawing a clipped segment.
-        If xx1 > Lx1 And xx1 < Lx2 And yy1 > Ly2 And yy1 < Ly1 And xOld > Lx1 And xOld < Lx2 And yOld > Ly2 And yOld < Ly1 Then
+        If xx1 > Lx1 And xx1 < Lx2 And yy1 < Ly2 And yy1 > Ly1 And xOld > Lx1 And xOld < Lx2 And yOld < Ly2 And yOld > Ly1 Then
             g.DrawLine(MyPen, CInt(xOld), CInt(yOld), CInt(xx1), CInt(yy1))
         End If
         xOld = xx1 : yOld = yy1

@@ -80,4 +80,36 @@ Public Class Graph3Tests
         Assert.Equal(2, Ink(100, 120, 1, 1) + Ink(40, 60, 1, 1))
         Assert.Equal(0, Ink(160, 60, 1, 1) + Ink(160, 130, 1, 1))
     End Sub
+
+    <Fact>
+    Sub DrawBoxDrawsInsideTheFrameOnly()
+        Dim p = Plot(0, 10)
+        p.DrawBox(2, -0.5, 12, 0.5, Color.Red, 1)
+        Assert.Equal(0, Ink(0, 0, 320, 260))
+        p.DrawBox(2, -0.5, 8, 0.5, Color.Red, 1)
+        Assert.Equal(4, Ink(88, 120, 1, 1) + Ink(232, 120, 1, 1) + Ink(160, 70, 1, 1) + Ink(160, 170, 1, 1))
+    End Sub
+
+    ' x = 1, 2, 3... lies at pixels 64, 88, 112... Points 3 and 6 are outside the frame.
+    <Fact>
+    Sub ATraceIsDrawnInsideTheFrameAndBreaksAtAPointOutside()
+        Dim p = Plot(0, 10)
+        p.DrawLine(1, 0, 2, 0, Color.Red, 1)
+        p.DrawLineTo(3, 2, Color.Red, 1)
+        p.DrawLineTo(4, 0, Color.Red, 1)
+        p.DrawLineTo(5, 0, Color.Red, 1)
+        p.DrawLineTo(6, 1.0E+12, Color.Red, 1)
+        p.DrawLineTo(7, 0, Color.Red, 1)
+        Assert.Equal(2, Ink(76, 120, 1, 1) + Ink(148, 120, 1, 1))
+        Assert.Equal(0, Ink(90, 0, 44, 260) + Ink(162, 0, 44, 260))
+    End Sub
+
+    <Fact>
+    Sub PutAPointDrawsItsDotAndLineInItsColour()
+        Dim p = Plot(0, 10)
+        p.PutAPoint(1, 0.5, Color.Red, 1)
+        p.PutAPoint(3, 0.5, Color.Red, 1)
+        Assert.Equal(Color.Red.ToArgb(), Px(88, 70))
+        Assert.Equal(Color.Red.ToArgb(), Px(112, 70))
+    End Sub
 End Class
