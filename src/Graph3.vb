@@ -201,10 +201,13 @@ Public Class Graph3
         MyBrush.Color = cl
         PCnv(x, y, 0, 0)
 
-        ' Rotation turns the whole surface about its origin, and the text is drawn at that origin.
+        ' Moves the origin to the point and turns about it, so the text drawn at the origin stands
+        ' at the point, turned.
+        g.TranslateTransform(xx1, yy1)
         g.RotateTransform(CSng(fAngle))
         g.DrawString(s, MyFont, MyBrush, 0, 0)
-        ' Reverses the rotation so later drawing on g is not turned.
+        ' Reverses the rotation and the move so later drawing on g is neither turned nor moved.
         g.RotateTransform(CSng(-fAngle))
+        g.TranslateTransform(-xx1, -yy1)
     End Sub
 End Class

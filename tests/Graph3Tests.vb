@@ -112,4 +112,15 @@ Public Class Graph3Tests
         Assert.Equal(Color.Red.ToArgb(), Px(88, 70))
         Assert.Equal(Color.Red.ToArgb(), Px(112, 70))
     End Sub
+
+    ' (1, 0.5) is at (64, 70); at -90 degrees the text runs up from there.
+    <Fact>
+    Sub RotatedDrawtextTurnsAboutItsPointAndLeavesGAsItWas()
+        Dim p = Plot(0, 10)
+        p.Drawtext("Volt", 1, 0.5, Color.Black, 10, -90)
+        Assert.True(Ink(64, 30, 20, 41) > 0)
+        Assert.Equal(0, Ink(0, 0, 20, 20))
+        p.DrawLine(2, 0, 8, 0, Color.Red, 1)
+        Assert.Equal(Color.Red.ToArgb(), Px(160, 120))
+    End Sub
 End Class
