@@ -2,9 +2,9 @@ Public Class Graph3Tests
     Private bmp As New Bitmap(320, 260)
     Private gr As Graphics = Graphics.FromImage(bmp)
 
-    ' The plot of the issues: pixels 40..280 by 20..220, y1 above y2 on the screen.
-    Private Function Plot(ByVal xn1 As Single, ByVal xn2 As Single) As Graph3
-        Return New Graph3(gr, 40, 20, 280, 220, xn1, -1, xn2, 1)
+    ' Values 0..10 by -1..1 on pixels 40..280 by 20..220: x = 1 is at 64, y = 0.5 at 70.
+    Private Function Plot() As Graph3
+        Return New Graph3(gr, 40, 20, 280, 220, 0, -1, 10, 1)
     End Function
 
     ' Counts the pixels of a rectangle that something was drawn on.
@@ -26,7 +26,7 @@ Public Class Graph3Tests
 
     <Fact>
     Sub ClearFrameCoversTheMarginAndDrawFrameLinesTheFourSides()
-        Dim p = Plot(0, 10)
+        Dim p = Plot()
         p.ClearFrame(Color.Red)
         Assert.Equal(Color.Red.ToArgb(), Px(39, 19))
         Assert.Equal(Color.Red.ToArgb(), Px(280, 220))
@@ -40,7 +40,7 @@ Public Class Graph3Tests
 
     <Fact>
     Sub DrawEllipseDrawsInsideTheFrameOnly()
-        Dim p = Plot(0, 10)
+        Dim p = Plot()
         p.DrawEllipse(2, 0.5, 12, -0.5, Color.Red, 1)
         Assert.Equal(0, Ink(0, 0, 320, 260))
         p.DrawEllipse(2, 0.5, 8, -0.5, Color.Red, 1)
@@ -56,14 +56,14 @@ Public Class Graph3Tests
     <InlineData("BC", 0, 120, 320, 140)>
     <InlineData("TC", 0, 0, 320, 120)>
     Sub AlignedDrawtextSitsOnItsSideOfThePoint(ByVal align As String, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer)
-        Plot(0, 10).Drawtext("100", 5, 0, Color.Black, 10, align, 4, 4)
+        Plot().Drawtext("100", 5, 0, Color.Black, 10, align, 4, 4)
         Assert.True(Ink(0, 0, 320, 260) > 0)
         Assert.Equal(0, Ink(x, y, w, h))
     End Sub
 
     <Fact>
     Sub DrawtextWithAnUnknownCodePutsItsTopLeftAtThePoint()
-        Plot(0, 10).Drawtext("100", 5, 0, Color.Black, 10, "XX", 20, 20)
+        Plot().Drawtext("100", 5, 0, Color.Black, 10, "XX", 20, 20)
         Assert.Equal(0, Ink(0, 0, 320, 120) + Ink(0, 0, 160, 260))
         Assert.True(Ink(160, 120, 12, 12) > 0)
     End Sub
@@ -83,7 +83,7 @@ Public Class Graph3Tests
 
     <Fact>
     Sub DrawBoxDrawsInsideTheFrameOnly()
-        Dim p = Plot(0, 10)
+        Dim p = Plot()
         p.DrawBox(2, -0.5, 12, 0.5, Color.Red, 1)
         Assert.Equal(0, Ink(0, 0, 320, 260))
         p.DrawBox(2, -0.5, 8, 0.5, Color.Red, 1)
@@ -93,7 +93,7 @@ Public Class Graph3Tests
     ' x = 1, 2, 3... lies at pixels 64, 88, 112... Points 3 and 6 are outside the frame.
     <Fact>
     Sub ATraceIsDrawnInsideTheFrameAndBreaksAtAPointOutside()
-        Dim p = Plot(0, 10)
+        Dim p = Plot()
         p.DrawLine(1, 0, 2, 0, Color.Red, 1)
         p.DrawLineTo(3, 2, Color.Red, 1)
         p.DrawLineTo(4, 0, Color.Red, 1)
@@ -106,7 +106,7 @@ Public Class Graph3Tests
 
     <Fact>
     Sub PutAPointDrawsItsDotAndLineInItsColour()
-        Dim p = Plot(0, 10)
+        Dim p = Plot()
         p.PutAPoint(1, 0.5, Color.Red, 1)
         p.PutAPoint(3, 0.5, Color.Red, 1)
         Assert.Equal(Color.Red.ToArgb(), Px(88, 70))
@@ -116,7 +116,7 @@ Public Class Graph3Tests
     ' (1, 0.5) is at (64, 70); at -90 degrees the text runs up from there.
     <Fact>
     Sub RotatedDrawtextTurnsAboutItsPointAndLeavesGAsItWas()
-        Dim p = Plot(0, 10)
+        Dim p = Plot()
         p.Drawtext("Volt", 1, 0.5, Color.Black, 10, -90)
         Assert.True(Ink(64, 30, 20, 41) > 0)
         Assert.Equal(0, Ink(0, 0, 20, 20))
