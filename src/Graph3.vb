@@ -126,10 +126,9 @@ Public Class Graph3
     End Sub
 
     Sub PutAPoint(ByVal x As Double, ByVal y As Double, ByVal cl As System.Drawing.Color, ByVal wl As Integer)
-        MyBrush.Color = cl : MyPen.Color = cl : MyPen.Width = wl
+        MyBrush.Color = cl : MyPen.Width = wl
         PCnv(x, y, 0, 0)
         If xx1 > Lx1 And xx1 < Lx2 And yy1 < Ly2 And yy1 > Ly1 Then
-            g.DrawLine(MyPen, CInt(xOld), CInt(yOld), CInt(xx1), CInt(yy1))
             g.FillRectangle(MyBrush, CInt(xx1), CInt(yy1), 1, 1)
         End If
         ' The position is stored even when the point is outside the frame, so the next line starts

@@ -104,13 +104,14 @@ Public Class Graph3Tests
         Assert.Equal(0, Ink(90, 0, 44, 260) + Ink(162, 0, 44, 260))
     End Sub
 
+    ' A line from the corner, or from the first point to the second, would ink more than two pixels.
     <Fact>
-    Sub PutAPointDrawsItsDotAndLineInItsColour()
+    Sub PutAPointDrawsOnlyItsDotInItsColour()
         Dim p = Plot()
         p.PutAPoint(1, 0.5, Color.Red, 1)
         p.PutAPoint(3, 0.5, Color.Red, 1)
-        Assert.Equal(Color.Red.ToArgb(), Px(88, 70))
         Assert.Equal(Color.Red.ToArgb(), Px(112, 70))
+        Assert.Equal(2, Ink(0, 0, 320, 260))
     End Sub
 
     ' (1, 0.5) is at (64, 70); at -90 degrees the text runs up from there.
