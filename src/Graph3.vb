@@ -103,6 +103,7 @@ Public Class Graph3
         Dim MyBrush1 As New System.Drawing.SolidBrush(cl)
         ' The fill includes the 2 px margin, so it also covers the frame lines.
         g.FillRectangle(MyBrush1, Lx1, Ly1, Lx2 - Lx1, Ly2 - Ly1)
+        MyBrush1.Dispose()
     End Sub
 
     Sub DrawBox(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal cl As System.Drawing.Color, ByVal wl As Integer)
@@ -191,6 +192,7 @@ Public Class Graph3
                 xx1 = xx1 - xs - textWidth : yy1 += ys
         End Select
         g.DrawString(s, MyFont, MyBrush, xx1, yy1)
+        MyFont.Dispose()
     End Sub
 
     Sub Drawtext(ByVal s As String, ByVal x As Double, ByVal y As Double, _
@@ -205,6 +207,7 @@ Public Class Graph3
         g.TranslateTransform(xx1, yy1)
         g.RotateTransform(CSng(fAngle))
         g.DrawString(s, MyFont, MyBrush, 0, 0)
+        MyFont.Dispose()
         ' Reverses the rotation and the move so later drawing on g is neither turned nor moved.
         g.RotateTransform(CSng(-fAngle))
         g.TranslateTransform(-xx1, -yy1)
