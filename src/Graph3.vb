@@ -78,17 +78,17 @@ Public Class Graph3
         index = StrConv(index, VbStrConv.ProperCase)
         Select Case index
             Case "T"
-                g.DrawLine(MyPen, CInt(Xo1), CInt(yy1), CInt(Xo2), CInt(yy1))
-                g.DrawLine(MyPen, CInt(Xo1), CInt(YO1), CInt(Xo1), CInt(YO2))
+                g.DrawLine(MyPen, Xo1, yy1, Xo2, yy1)
+                g.DrawLine(MyPen, Xo1, YO1, Xo1, YO2)
             Case "L"
-                g.DrawLine(MyPen, CInt(Xo1), CInt(YO1), CInt(Xo2), CInt(YO1))
-                g.DrawLine(MyPen, CInt(Xo1), CInt(YO2), CInt(Xo1), CInt(YO1))
+                g.DrawLine(MyPen, Xo1, YO1, Xo2, YO1)
+                g.DrawLine(MyPen, Xo1, YO2, Xo1, YO1)
             Case "R"
-                g.DrawLine(MyPen, CInt(Xo1), CInt(YO2), CInt(Xo2), CInt(YO2))
-                g.DrawLine(MyPen, CInt(Xo1), CInt(YO2), CInt(Xo1), CInt(YO1))
+                g.DrawLine(MyPen, Xo1, YO2, Xo2, YO2)
+                g.DrawLine(MyPen, Xo1, YO2, Xo1, YO1)
             Case "+"
-                g.DrawLine(MyPen, CInt(Xo1), CInt(yy1), CInt(Xo2), CInt(yy1))
-                g.DrawLine(MyPen, CInt(xx1), CInt(YO1), CInt(xx1), CInt(YO2))
+                g.DrawLine(MyPen, Xo1, yy1, Xo2, yy1)
+                g.DrawLine(MyPen, xx1, YO1, xx1, YO2)
         End Select
     End Sub
 
@@ -130,7 +130,7 @@ Public Class Graph3
         MyBrush.Color = cl : MyPen.Width = wl
         PCnv(x, y, 0, 0)
         If xx1 > Lx1 And xx1 < Lx2 And yy1 < Ly2 And yy1 > Ly1 Then
-            g.FillRectangle(MyBrush, CInt(xx1), CInt(yy1), 1, 1)
+            g.FillRectangle(MyBrush, xx1, yy1, 1, 1)
         End If
         ' The position is stored even when the point is outside the frame, so the next line starts
         ' from this point.
@@ -153,7 +153,7 @@ Public Class Graph3
         ' A segment is drawn only when both ends are inside the frame. Points outside the frame
         ' break the trace instead of drawing a clipped segment.
         If xx1 > Lx1 And xx1 < Lx2 And yy1 < Ly2 And yy1 > Ly1 And xOld > Lx1 And xOld < Lx2 And yOld < Ly2 And yOld > Ly1 Then
-            g.DrawLine(MyPen, CInt(xOld), CInt(yOld), CInt(xx1), CInt(yy1))
+            g.DrawLine(MyPen, xOld, yOld, xx1, yy1)
         End If
         xOld = xx1 : yOld = yy1
     End Sub
